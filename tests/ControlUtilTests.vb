@@ -12,7 +12,8 @@ Public Class ControlUtilTests
 
     <Fact()> Public Sub SizeWrapsAtMaxWidth()
         Dim sizLine As Size = ControlUtil.GetSize("Hi", 1000, Nothing)
-        Assert.InRange(sizLine.Width, 1, 499)
+        Assert.InRange(sizLine.Width, 2, 499)
+        Assert.Equal(sizLine, ControlUtil.GetSize("Hi", sizLine.Width * 3 \ 2, Nothing))
         Dim sizWrapped As Size = ControlUtil.GetSize(New String("W"c, 40), 50, Nothing)
         Assert.Equal(50, sizWrapped.Width)
         Assert.True(sizWrapped.Height >= sizLine.Height * 2)

@@ -18,11 +18,15 @@ Public Class NumericControlsTests
         Next
     End Sub
 
-    ' Shows a form with a 90-pixel box at (10, 10) and opens its keypad with a "..." press.
+    ' Shows a form with a 90-pixel box at (10, 10) in a panel at (20, 40) and opens its keypad
+    ' with a "..." press.
     Private Function OpenKeypad(ByVal txt As NumericTextBox) As NumericInputPanel
         Dim frm As New Form
+        Dim pnl As New Panel
+        pnl.Location = New Point(20, 40)
         txt.Bounds = New Rectangle(10, 10, 90, 20)
-        frm.Controls.Add(txt)
+        pnl.Controls.Add(txt)
+        frm.Controls.Add(pnl)
         frm.Show()
         txt.Refresh()
         PressAt(txt, 85, 10)
@@ -66,7 +70,7 @@ Public Class NumericControlsTests
         Dim txt As New NumericTextBox
         txt.Value = 42
         Dim pnl As NumericInputPanel = OpenKeypad(txt)
-        Assert.Equal(New Point(10, 30), pnl.Location)
+        Assert.Equal(New Point(30, 70), pnl.Location)
 
         PressKeys(pnl, "5")
         Assert.Equal(5D, txt.Value)
@@ -80,10 +84,12 @@ Public Class NumericControlsTests
         Assert.Equal(-7D, txt.Value)
         PressKeys(pnl, "C07")
         Assert.Equal("7", txt.Text)
+        PressKeys(pnl, "Cnn")
+        Assert.Equal("0", txt.Text)
 
         PressAt(txt, 85, 10)
         Assert.True(pnl.IsDisposed)
-        Assert.Empty(txt.Parent.Controls.OfType(Of NumericInputPanel)())
+        Assert.Empty(txt.FindForm().Controls.OfType(Of NumericInputPanel)())
         txt.FindForm().Close()
     End Sub
 

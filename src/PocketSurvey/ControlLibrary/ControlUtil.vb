@@ -81,21 +81,25 @@ Namespace PocketSurvey.ControlLibrary
 
         Public Shared Function GetSize(ByVal _text As String, ByVal maxWidth As Integer, ByVal fontSourceControl As Control) As Size
 
-            Dim graphics As Graphics = Graphics.FromImage(New Bitmap(1, 1))
+            Dim measureBitmap As New Bitmap(1, 1)
+            Dim graphics As Graphics = Graphics.FromImage(measureBitmap)
 
             ' Always measures in 10-point Arial.
-            Dim SizeF_Needed As SizeF = graphics.MeasureString(_text, New Font("arial", 10, FontStyle.Regular))
+            Dim measureFont As New Font("arial", 10, FontStyle.Regular)
+            Dim SizeF_Needed As SizeF = graphics.MeasureString(_text, measureFont)
             Dim lineCount As Integer
 
-            ' maxWidth must be above zero. The line count is rounded, not truncated: 250 measured
-            ' pixels at a maxWidth of 100 gives 3.5 lines, rounded to 4.
-            lineCount = CInt(CInt(SizeF_Needed.Width) / maxWidth + 1)
+            ' maxWidth must be above zero. The line count is whole lines plus one: 250 measured
+            ' pixels at a maxWidth of 100 gives 2 + 1 = 3 lines.
+            lineCount = CInt(SizeF_Needed.Width) \ maxWidth + 1
             If lineCount = 1 Then
                 GetSize = New Size(CInt(SizeF_Needed.Width), CInt(SizeF_Needed.Height))
             Else
                 GetSize = New Size(maxWidth, CInt(SizeF_Needed.Height) * lineCount)
             End If
             graphics.Dispose()
+            measureFont.Dispose()
+            measureBitmap.Dispose()
 
         End Function
 

@@ -54,7 +54,7 @@ Namespace PocketSurvey.ControlLibrary
                         ' Turning decimals off rounds the current text to a whole number.
                         ' Convert.ToInt64 rounds halves to even, so 2.5 becomes 2 and 3.5 becomes
                         ' 4.
-                        Me.Text = CStr(Convert.ToInt64(Decimal.Parse(Me.Text)))
+                        Me.Text = CStr(Convert.ToInt64(ControlUtil.ParseLax(Me.Text)))
                     End If
                 End If
                 Me.Invalidate()
@@ -99,6 +99,7 @@ Namespace PocketSurvey.ControlLibrary
             ' The bitmap is replaced only when the size changes. Every pixel is redrawn on it
             ' before one copy to the screen, so the background never needs erasing.
             If Not _offscreenBitmap.Size.Equals(Me.ClientSize) Then
+                _offscreenBitmap.Dispose()
                 _offscreenBitmap = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
             End If
 
@@ -146,6 +147,8 @@ Namespace PocketSurvey.ControlLibrary
             Dim cancelTextSizef As SizeF = gr.MeasureString(cancelText, cellFont)
             Dim cancelRenderRect As Rectangle = ControlUtil.GetAlignedRectangle(buttonRect, CType(cancelTextSizef.Width, Integer) + 1, CType(cancelTextSizef.Height, Integer), MyContentAlignment.MiddleCenter)
             gr.DrawString(cancelText, cellFont, buttonTextBrush, cancelRenderRect.X, cancelRenderRect.Y)
+            cellFont.Dispose()
+            gr.Dispose()
 
             e.Graphics.DrawImage(_offscreenBitmap, 0, 0)
 
@@ -279,7 +282,7 @@ Namespace PocketSurvey.ControlLibrary
                 If (oldTextValue = "") Then
                     Me.Text = "-"
                 Else
-                    Me.Text = CStr(Decimal.Negate(Decimal.Parse(oldTextValue)))
+                    Me.Text = CStr(Decimal.Negate(ControlUtil.ParseLax(oldTextValue)))
                 End If
             ElseIf (currentText = ".") Then
                 ' At most one decimal point is accepted; a second press is ignored.
@@ -411,7 +414,7 @@ Namespace PocketSurvey.ControlLibrary
 
             AddHandler _numericInputPanel.TextChanged, AddressOf Panel_TextChanged
 
-            _numericInputPanel.Location = New Point(Me.Bounds.Left, Me.Bounds.Bottom)
+            _numericInputPanel.Location = Me.Parent.TopLevelControl.PointToClient(Me.Parent.PointToScreen(New Point(Me.Bounds.Left, Me.Bounds.Bottom)))
             ' Setting Size raises OnResize on the panel, which sets up its grid before it first
             ' paints or takes a press.
             _numericInputPanel.Size = New Size(Me.Width, 100)
@@ -514,6 +517,7 @@ Namespace PocketSurvey.ControlLibrary
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
 
             If Not _offscreenBitmap.Size.Equals(Me.ClientSize) Then
+                _offscreenBitmap.Dispose()
                 _offscreenBitmap = New Bitmap(Me.ClientSize.Width, Me.ClientSize.Height)
             End If
 
@@ -528,19 +532,21 @@ Namespace PocketSurvey.ControlLibrary
             Dim buttonString As String = "..."
             Dim buttonTextSizeF As SizeF = gr.MeasureString(buttonString, myFont)
             Dim renderRect As Rectangle = ControlUtil.GetAlignedRectangle(_buttonRect, CType(buttonTextSizeF.Width, Integer) + 1, CType(buttonTextSizeF.Height, Integer), MyContentAlignment.MiddleCenter)
-            gr.FillRectangle(New SolidBrush(Color.LightGray), _buttonRect)
-            gr.DrawRectangle(New Pen(Color.Black), _buttonRect)
-            gr.DrawString(buttonString, myFont, New SolidBrush(Color.Black), renderRect.X, renderRect.Y)
+            gr.FillRectangle(Brushes.LightGray, _buttonRect)
+            gr.DrawRectangle(Pens.Black, _buttonRect)
+            gr.DrawString(buttonString, myFont, Brushes.Black, renderRect.X, renderRect.Y)
 
             ' Change the boundry for the WM_Paint
             Dim displayRect As New Rectangle(0, 0, _buttonRect.Left, Me.ClientSize.Height - 1)
 
-            gr.DrawRectangle(New Pen(Color.Black), displayRect)
+            gr.DrawRectangle(Pens.Black, displayRect)
 
             Dim textSizeF As SizeF = gr.MeasureString(Me.Text, myFont)
             renderRect = ControlUtil.GetAlignedRectangle(displayRect, CType(textSizeF.Width, Integer) + 1, CType(textSizeF.Height, Integer), MyContentAlignment.MiddleRight)
 
-            gr.DrawString(Me.Text, myFont, New SolidBrush(Color.Black), renderRect.X, renderRect.Y)
+            gr.DrawString(Me.Text, myFont, Brushes.Black, renderRect.X, renderRect.Y)
+            myFont.Dispose()
+            gr.Dispose()
 
             e.Graphics.DrawImage(_offscreenBitmap, 0, 0)
 
