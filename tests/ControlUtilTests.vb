@@ -4,10 +4,10 @@ Public Class ControlUtilTests
 
     <Fact()> Public Sub AlignedRectangleFitsAndClamps()
         Dim r As New Rectangle(10, 20, 100, 50)
-        Assert.Equal(New Rectangle(10, 20, 20, 10), ControlUtil.GetAlignedRectangle(r, 20, 10, MyContentAlignment.TopLeft))
-        Assert.Equal(New Rectangle(50, 40, 20, 10), ControlUtil.GetAlignedRectangle(r, 20, 10, MyContentAlignment.MiddleCenter))
-        Assert.Equal(New Rectangle(90, 60, 20, 10), ControlUtil.GetAlignedRectangle(r, 20, 10, MyContentAlignment.BottomRight))
-        Assert.Equal(r, ControlUtil.GetAlignedRectangle(r, 200, 100, MyContentAlignment.BottomRight))
+        Assert.Equal(New Rectangle(10, 20, 20, 10), ControlUtil.GetAlignedRectangle(r, 20, 10, ContentAlignment.TopLeft))
+        Assert.Equal(New Rectangle(50, 40, 20, 10), ControlUtil.GetAlignedRectangle(r, 20, 10, ContentAlignment.MiddleCenter))
+        Assert.Equal(New Rectangle(90, 60, 20, 10), ControlUtil.GetAlignedRectangle(r, 20, 10, ContentAlignment.BottomRight))
+        Assert.Equal(r, ControlUtil.GetAlignedRectangle(r, 200, 100, ContentAlignment.BottomRight))
     End Sub
 
     <Fact()> Public Sub SizeWrapsAtMaxWidth()

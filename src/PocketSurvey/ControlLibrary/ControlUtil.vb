@@ -5,28 +5,28 @@ Namespace PocketSurvey.ControlLibrary
 
     Public Class ControlUtil
 
-        Public Shared Function HasTop(ByVal ca As MyContentAlignment) As Boolean
-            Return (ca = MyContentAlignment.TopCenter Or ca = MyContentAlignment.TopLeft Or ca = MyContentAlignment.TopRight)
+        Public Shared Function HasTop(ByVal ca As ContentAlignment) As Boolean
+            Return (ca = ContentAlignment.TopCenter Or ca = ContentAlignment.TopLeft Or ca = ContentAlignment.TopRight)
         End Function
 
-        Public Shared Function HasMiddle(ByVal ca As MyContentAlignment) As Boolean
-            Return (ca = MyContentAlignment.MiddleCenter Or ca = MyContentAlignment.MiddleLeft Or ca = MyContentAlignment.MiddleRight)
+        Public Shared Function HasMiddle(ByVal ca As ContentAlignment) As Boolean
+            Return (ca = ContentAlignment.MiddleCenter Or ca = ContentAlignment.MiddleLeft Or ca = ContentAlignment.MiddleRight)
         End Function
 
-        Public Shared Function HasBottom(ByVal ca As MyContentAlignment) As Boolean
-            Return (ca = MyContentAlignment.BottomCenter Or ca = MyContentAlignment.BottomLeft Or ca = MyContentAlignment.BottomRight)
+        Public Shared Function HasBottom(ByVal ca As ContentAlignment) As Boolean
+            Return (ca = ContentAlignment.BottomCenter Or ca = ContentAlignment.BottomLeft Or ca = ContentAlignment.BottomRight)
         End Function
 
-        Public Shared Function HasLeft(ByVal ca As MyContentAlignment) As Boolean
-            Return (ca = MyContentAlignment.BottomLeft Or ca = MyContentAlignment.MiddleLeft Or ca = MyContentAlignment.TopLeft)
+        Public Shared Function HasLeft(ByVal ca As ContentAlignment) As Boolean
+            Return (ca = ContentAlignment.BottomLeft Or ca = ContentAlignment.MiddleLeft Or ca = ContentAlignment.TopLeft)
         End Function
 
-        Public Shared Function HasCenter(ByVal ca As MyContentAlignment) As Boolean
-            Return (ca = MyContentAlignment.BottomCenter Or ca = MyContentAlignment.MiddleCenter Or ca = MyContentAlignment.TopCenter)
+        Public Shared Function HasCenter(ByVal ca As ContentAlignment) As Boolean
+            Return (ca = ContentAlignment.BottomCenter Or ca = ContentAlignment.MiddleCenter Or ca = ContentAlignment.TopCenter)
         End Function
 
-        Public Shared Function HasRight(ByVal ca As MyContentAlignment) As Boolean
-            Return (ca = MyContentAlignment.BottomRight Or ca = MyContentAlignment.MiddleRight Or ca = MyContentAlignment.TopRight)
+        Public Shared Function HasRight(ByVal ca As ContentAlignment) As Boolean
+            Return (ca = ContentAlignment.BottomRight Or ca = ContentAlignment.MiddleRight Or ca = ContentAlignment.TopRight)
         End Function
 
         ''' <summary>
@@ -34,23 +34,23 @@ Namespace PocketSurvey.ControlLibrary
         ''' alignments keep r's own edge. Example: r height 20 and height 10 with a Middle alignment
         ''' moves Y down by 5.
         ''' </summary>
-        Public Shared Function GetAlignedRectangle(ByVal r As Rectangle, ByVal width As Integer, ByVal height As Integer, ByVal MyContentAlignment As MyContentAlignment) As Rectangle
+        Public Shared Function GetAlignedRectangle(ByVal r As Rectangle, ByVal width As Integer, ByVal height As Integer, ByVal contentAlignment As ContentAlignment) As Rectangle
 
             width = Math.Min(width, r.Width)
             height = Math.Min(height, r.Height)
 
-            If HasMiddle(MyContentAlignment) Then
+            If HasMiddle(contentAlignment) Then
                 ' The halved gap is a Double and is rounded back to an Integer, so an odd gap
                 ' cannot be split exactly.
                 r.Y += (r.Height - height) / 2
             End If
-            If HasBottom(MyContentAlignment) Then
+            If HasBottom(contentAlignment) Then
                 r.Y = r.Bottom - height
             End If
-            If HasCenter(MyContentAlignment) Then
+            If HasCenter(contentAlignment) Then
                 r.X += (r.Width - width) / 2
             End If
-            If HasRight(MyContentAlignment) Then
+            If HasRight(contentAlignment) Then
                 r.X = r.Right - width
             End If
 

@@ -123,7 +123,7 @@ Namespace PocketSurvey.ControlLibrary
                         gr.DrawRectangle(buttonPen, buttonRect)
                         Dim cellText As String = textMatrix(doTheRow)(doTheColumn)
                         Dim cellTextSizef As SizeF = gr.MeasureString(cellText, cellFont)
-                        Dim renderRect As Rectangle = ControlUtil.GetAlignedRectangle(buttonRect, CType(cellTextSizef.Width, Integer) + 1, CType(cellTextSizef.Height, Integer), MyContentAlignment.MiddleCenter)
+                        Dim renderRect As Rectangle = ControlUtil.GetAlignedRectangle(buttonRect, CType(cellTextSizef.Width, Integer) + 1, CType(cellTextSizef.Height, Integer), ContentAlignment.MiddleCenter)
                         gr.DrawString(cellText, cellFont, buttonTextBrush, renderRect.X, renderRect.Y)
                     Next doTheColumn
                 End If
@@ -145,7 +145,7 @@ Namespace PocketSurvey.ControlLibrary
 
             Dim cancelText As String = "Clear"
             Dim cancelTextSizef As SizeF = gr.MeasureString(cancelText, cellFont)
-            Dim cancelRenderRect As Rectangle = ControlUtil.GetAlignedRectangle(buttonRect, CType(cancelTextSizef.Width, Integer) + 1, CType(cancelTextSizef.Height, Integer), MyContentAlignment.MiddleCenter)
+            Dim cancelRenderRect As Rectangle = ControlUtil.GetAlignedRectangle(buttonRect, CType(cancelTextSizef.Width, Integer) + 1, CType(cancelTextSizef.Height, Integer), ContentAlignment.MiddleCenter)
             gr.DrawString(cancelText, cellFont, buttonTextBrush, cancelRenderRect.X, cancelRenderRect.Y)
             cellFont.Dispose()
             gr.Dispose()
@@ -531,7 +531,7 @@ Namespace PocketSurvey.ControlLibrary
             _buttonRect = New Rectangle(Me.ClientSize.Width - 17, 0, 16, Me.ClientSize.Height - 1)
             Dim buttonString As String = "..."
             Dim buttonTextSizeF As SizeF = gr.MeasureString(buttonString, myFont)
-            Dim renderRect As Rectangle = ControlUtil.GetAlignedRectangle(_buttonRect, CType(buttonTextSizeF.Width, Integer) + 1, CType(buttonTextSizeF.Height, Integer), MyContentAlignment.MiddleCenter)
+            Dim renderRect As Rectangle = ControlUtil.GetAlignedRectangle(_buttonRect, CType(buttonTextSizeF.Width, Integer) + 1, CType(buttonTextSizeF.Height, Integer), ContentAlignment.MiddleCenter)
             gr.FillRectangle(Brushes.LightGray, _buttonRect)
             gr.DrawRectangle(Pens.Black, _buttonRect)
             gr.DrawString(buttonString, myFont, Brushes.Black, renderRect.X, renderRect.Y)
@@ -542,7 +542,7 @@ Namespace PocketSurvey.ControlLibrary
             gr.DrawRectangle(Pens.Black, displayRect)
 
             Dim textSizeF As SizeF = gr.MeasureString(Me.Text, myFont)
-            renderRect = ControlUtil.GetAlignedRectangle(displayRect, CType(textSizeF.Width, Integer) + 1, CType(textSizeF.Height, Integer), MyContentAlignment.MiddleRight)
+            renderRect = ControlUtil.GetAlignedRectangle(displayRect, CType(textSizeF.Width, Integer) + 1, CType(textSizeF.Height, Integer), ContentAlignment.MiddleRight)
 
             gr.DrawString(Me.Text, myFont, Brushes.Black, renderRect.X, renderRect.Y)
             myFont.Dispose()
