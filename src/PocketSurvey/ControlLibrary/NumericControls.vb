@@ -1,6 +1,5 @@
 Imports System.Windows.Forms
 Imports System.Drawing
-Imports System.Runtime.InteropServices
 
 #Region " NumericInputPanel "
 
@@ -199,9 +198,9 @@ Namespace PocketSurvey.ControlLibrary
         Private Function HitTest(ByVal x As Integer, ByVal y As Integer, ByRef row As Integer, ByRef column As Integer) As Boolean
             ' Dividing by Height + 1 keeps the last pixel inside the last row. With a height of 99
             ' and y = 99, 495 / 100 = 4.95 floors to row 4.
-            row = CInt(Int(CDbl((y - gridBounds.Top) * rowCount) / CDbl(gridBounds.Height + 1)))
+            row = CInt(Int((y - gridBounds.Top) * rowCount / (gridBounds.Height + 1)))
             If (row < (rowCount - 1)) Then
-                column = CInt(Int(CDbl((x - gridBounds.Left) * columnCount) / CDbl(gridBounds.Width + 1)))
+                column = CInt(Int((x - gridBounds.Left) * columnCount / (gridBounds.Width + 1)))
             Else
                 column = 0
             End If
@@ -286,7 +285,7 @@ Namespace PocketSurvey.ControlLibrary
                 End If
             ElseIf (currentText = ".") Then
                 ' At most one decimal point is accepted; a second press is ignored.
-                If (oldTextValue.IndexOf(CChar(".")) = -1) Then
+                If (oldTextValue.IndexOf("."c) = -1) Then
                     Me.Text = oldTextValue + "."
                 End If
             ElseIf (currentText = "Clear") Then
